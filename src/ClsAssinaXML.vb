@@ -16,6 +16,10 @@ Public Class ClsAssinaXML
     Private WithEvents listCert As ListBox
     Private CertSel As String
 
+    Public Sub New()
+        leConfig()
+    End Sub
+
     ''' <summary>
     ''' Only a 0 from the three-argument overload passes through. That overload's own 1 and -1 both
     ''' come back as -1 here, and the URL sent on is empty.
@@ -149,7 +153,7 @@ Public Class ClsAssinaXML
     Private Sub leConfig()
         Try
             Dim caminho As String
-            caminho = System.Reflection.Assembly.GetExecutingAssembly.CodeBase + "\SyveLin.config"
+            caminho = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location) + "\SyveLin.config"
 
             mgeraLog = False
             mdiasLog = 30
@@ -197,7 +201,8 @@ Public Class ClsAssinaXML
         Try
 
             'verifica se tem arquivo
-            Dim nfo As New DirectoryInfo(SPathFile)
+            ' An empty path means the working folder.
+            Dim nfo As New DirectoryInfo(If(SPathFile = "", ".", SPathFile))
             ' With no log files nothing is cleaned and no marker is written.
             If nfo.GetFiles("SyveLin*log*.txt").Length = 0 Then
                 Exit Sub
