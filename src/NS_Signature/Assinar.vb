@@ -163,7 +163,7 @@ Public Class Assinar
             Dim cParaColocarCertificado As New X509Certificates.X509Store(X509Certificates.StoreName.My, X509Certificates.StoreLocation.CurrentUser)
 1437:
             cParaColocarCertificado.Open(X509Certificates.OpenFlags.OpenExistingOnly)
-            Dim certCollection As X509Certificate2Collection = cParaColocarCertificado.Certificates
+            Dim certCollection As New X509Certificate2Collection(cParaColocarCertificado.Certificates)
             Dim cParaColocarCertificado2 As New X509Certificates.X509Store(X509Certificates.StoreName.TrustedPeople, X509Certificates.StoreLocation.CurrentUser)
 1438:
             cParaColocarCertificado2.Open(X509Certificates.OpenFlags.OpenExistingOnly)
