@@ -18,5 +18,5 @@ for cn in "EMPRESA X:11111111000111" "EMPRESA Y:22222222000122"; do
     openssl x509 -in "$tmp/c.pem" -outform DER -out "$tmp/c.cer"
     certmgr -importKey -c -p teste My "$tmp/c.pfx" >/dev/null
     certmgr -add -c My "$tmp/c.cer" >/dev/null
+    openssl x509 -in "$tmp/c.pem" -noout -subject -serial
 done
-certmgr -list -c My | grep -E "Subject|Serial"
