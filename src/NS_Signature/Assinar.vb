@@ -163,6 +163,7 @@ Public Class Assinar
             Dim cParaColocarCertificado As New X509Certificates.X509Store(X509Certificates.StoreName.My, X509Certificates.StoreLocation.CurrentUser)
 1437:
             cParaColocarCertificado.Open(X509Certificates.OpenFlags.OpenExistingOnly)
+            ' A copy: under Mono, closing the store empties the collection that Certificates returned.
             Dim certCollection As New X509Certificate2Collection(cParaColocarCertificado.Certificates)
             Dim cParaColocarCertificado2 As New X509Certificates.X509Store(X509Certificates.StoreName.TrustedPeople, X509Certificates.StoreLocation.CurrentUser)
 1438:
