@@ -69,8 +69,13 @@ Public Class RemotoTests
 
     <Fact>
     Public Sub J4_EscolheCertificadoDoServico()
-        ' The X button closes the dialog and the whole list comes back.
-        Dim lista As String = LeCertificadoComDialogo(Sub(frm) frm.Controls.OfType(Of Panel).First.Controls.OfType(Of Button).First(Function(b) b.Text = "X").PerformClick())
+        ' The dialog lists the service's entries; its X button closes it and the whole list comes back.
+        Dim listados As Integer
+        Dim lista As String = LeCertificadoComDialogo(Sub(frm)
+                                                          listados = frm.Controls.OfType(Of ListView).First.Items.Count
+                                                          frm.Controls.OfType(Of Panel).First.Controls.OfType(Of Button).First(Function(b) b.Text = "X").PerformClick()
+                                                      End Sub)
+        Assert.Equal(2, listados)
         Dim entradas() As String = lista.Split(Chr(10))
         Assert.Equal(3, entradas.Length)
         Assert.Contains(entradas, Function(e) e.StartsWith("PJ=11111111000111RZ=EMPRESA XDV="))
