@@ -30,24 +30,12 @@ Public Class SoapNetExt
         cliente.Headers.Add(HttpRequestHeader.ContentType, "text/xml; charset=utf-8")
         cliente.Headers.Add("SOAPAction", """" & NamespaceServico & methodName & """")
 
-        Dim resposta As String
-        Try
-            resposta = cliente.UploadString(url, envelope)
-        Catch ex As WebException When ex.Response IsNot Nothing
-            ' A fault comes back with HTTP 500; its faultstring is the better message.
-            Dim leitor As New IO.StreamReader(ex.Response.GetResponseStream)
-            Dim falha As New XmlDocument
-            falha.LoadXml(leitor.ReadToEnd)
-            Dim texto As XmlNodeList = falha.GetElementsByTagName("faultstring")
-            If texto.Count = 0 Then Throw
-            Throw New Exception(texto(0).InnerText, ex)
-        End Try
-
+        ' A SOAP fault comes back with HTTP 500, so WebClient throws for it as for any HTTP error.
         Dim xDoc As New XmlDocument
-        xDoc.LoadXml(resposta)
+        xDoc.LoadXml(cliente.UploadString(url, envelope))
         Dim resultado As XmlNodeList = xDoc.GetElementsByTagName(methodName & "Result", NamespaceServico)
         If resultado.Count = 0 Then
-            Throw New Exception("Resposta sem " & methodName & "Result: " & resposta)
+            Throw New Exception("Resposta sem " & methodName & "Result: " & xDoc.OuterXml)
         End If
         Return resultado(0).InnerText
     End Function
