@@ -5,11 +5,10 @@ Public Class LogTests
 
     Private ReadOnly config As String = Path.Combine(Path.GetDirectoryName(GetType(ClsAssinaXML).Assembly.Location), "SyveLin.config")
 
-    Private Shared Function LogAntigo(ByVal nome As String, ByVal dias As Integer) As String
+    Private Shared Sub LogAntigo(ByVal nome As String, ByVal dias As Integer)
         File.WriteAllText(nome, "")
         File.SetLastWriteTime(nome, Now.AddDays(-dias))
-        Return nome
-    End Function
+    End Sub
 
     <Fact>
     Public Sub J5_GravaLogEApagaLogsAntigos()
