@@ -1,3 +1,5 @@
+Imports System.IO
+Imports System.Security.Cryptography.X509Certificates
 Imports Xunit
 
 Public Class AssinarTests
@@ -25,6 +27,26 @@ Public Class AssinarTests
         Assert.Contains("Não encontrou cert valido", obj.AssinarArquivoString(arquivo, "00"))
         Assert.False(AssinadoPor(arquivo, Certificado("EMPRESA Y")))
         Assert.Equal(-1, obj.AssinarArquivo(arquivo.Replace("evento", "inexistente"), "00", ""))
+    End Sub
+
+    <Fact>
+    Public Sub J1_ProcuraONrInscForaDoCaminhoUsual()
+        Dim arquivo As String = Path.Combine(NovaPastaDeTrabalho(), "evento.xml")
+        File.WriteAllText(arquivo, "<evtInfoEmpregador Id=""ID1""><ideEvento><tpAmb>2</tpAmb></ideEvento>" &
+            "<ideEmpregador><tpInsc>1</tpInsc><nrInsc>22222222000122</nrInsc></ideEmpregador></evtInfoEmpregador>")
+        Assert.Equal(0, New ClsAssinaXML().AssinarArquivo(arquivo, "00"))
+        Assert.True(AssinadoPor(arquivo, Certificado("EMPRESA Y")))
+        File.WriteAllText(arquivo, "<eSocial><evtInfoEmpregador Id=""ID1""><ideEvento><tpAmb>2</tpAmb></ideEvento></evtInfoEmpregador></eSocial>")
+        Assert.Equal(-1, New ClsAssinaXML().AssinarArquivo(arquivo, "00"))
+    End Sub
+
+    <Fact>
+    Public Sub J1_FalhaAoAssinar_DeixaOArquivoNoLugar()
+        Dim arquivo As String = EscreveEvento("22222222000122")
+        Dim original As String = File.ReadAllText(arquivo)
+        Dim semChave As New X509Certificate2(Certificado("EMPRESA Y").RawData)
+        Assert.ThrowsAny(Of Exception)(Function() New NS_Signature.Assinar().AssinarXML(arquivo, semChave))
+        Assert.Equal(original, File.ReadAllText(arquivo))
     End Sub
 
 End Class

@@ -117,10 +117,10 @@ Public Class Assinar
             CryptoConfig.AddAlgorithm(GetType(SyveLin.NS_RSAPKCS1SHA256SD.RSAPKCS1SHA256SignatureDescription), New String() {"http://www.w3.org/2001/04/xmldsig-more#rsa-sha256"})
             Dim xSignVerifyEnvelope As New SignVerify.SignVerifyEnvelope
 1267:
-            ' The original is moved aside so SignXmlFile can read the "_tmp.xml" copy and write
-            ' the signed result back under the original path. The temporary copy is deleted only
-            ' after signing returns.
-            Rename(pArquivoXML, pArquivoXML.Replace(".xml", "_tmp.xml"))
+            ' The original is copied aside so SignXmlFile can read the "_tmp.xml" copy and write
+            ' the signed result back under the original path, which keeps the original if signing
+            ' fails. The temporary copy is deleted only after signing returns.
+            FileCopy(pArquivoXML, pArquivoXML.Replace(".xml", "_tmp.xml"))
 1268:
 1269:
             Mensagem += xSignVerifyEnvelope.SignXmlFile(pArquivoXML.Replace(".xml", "_tmp.xml"), pArquivoXML, pCertificado)
@@ -201,18 +201,17 @@ Public Class Assinar
             ' empregador, nrInsc
             Try
 1452:
-                If xDoc.Name = "#document" Then
+                If xDoc.LastChild.FirstChild("ideEmpregador") IsNot Nothing Then
 1453:
-                    ' Expects the tax ID at root element, then its first child, then
-                    ' ideEmpregador, then nrInsc. A missing element yields Nothing, and the
-                    ' NullReferenceException lands in the Catch below.
+                    ' The usual place of the tax ID: root element, then its first child, then
+                    ' ideEmpregador, then nrInsc. Elsewhere, the search below looks for it.
                     CNPJ = xDoc.LastChild.FirstChild("ideEmpregador")("nrInsc").InnerText
 1454:
                 ElseIf xDoc.Name = "eSocial" Then
 1455:
                     CNPJ = xDoc.FirstChild("ideEmpregador")("nrInsc").InnerText
 1456:
-                ElseIf xDoc.SelectSingleNode("ideEmpregador").Name = "ideEmpregador" Then
+                ElseIf xDoc.SelectSingleNode("ideEmpregador") IsNot Nothing Then
 1457:
                     CNPJ = xDoc.SelectSingleNode("ideEmpregador")("nrInsc").InnerText
                 Else
@@ -243,13 +242,15 @@ Public Class Assinar
 
                         Next
                     Next
+                    ' No nrInsc anywhere: the Catch below reports it.
+                    If CNPJ = "" Then Throw New Exception("nrInsc não encontrado")
 
                 End If
 CNPJEncontrado:
                 xDoc = Nothing
             Catch ex As Exception
                 Mensagem = ex.Message & "  linha: " & Erl() & vbCrLf
-                Throw New Exception("Não encontrou o CNPJ no xml - CN" & vbCrLf & vbCrLf & xDoc.FirstChild("ideEmpregador")("nrInsc").InnerText & vbCrLf & vbCrLf & ex.Message)
+                Throw New Exception("Não encontrou o CNPJ no xml - CN" & vbCrLf & vbCrLf & ex.Message)
             End Try
 
             Try
@@ -309,7 +310,7 @@ CNPJEncontrado:
 
 1488:
             ' AssinarXML reads pXML from disk again, so it signs the file as stored.
-            Mensagem += AssinarXML(pXML, mCert)
+            Mensagem = AssinarXML(pXML, mCert)
 1491:
 1492:
             Return Mensagem
@@ -406,7 +407,7 @@ CNPJEncontrado:
                     Dim arrNomeCert() As String = Split(coll(0).SubjectName.Name(), ", ")
                     For Each parte As String In arrNomeCert
                         If (parte Like "CN=*") Then
-                            nome = parte.Substring(3, parte.IndexOf(":") - 3)
+                            nome = parte.Substring(3, If(parte.IndexOf(":") > -1, parte.IndexOf(":"), parte.Length) - 3)
                         End If
                     Next
                     Return nome
