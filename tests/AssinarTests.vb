@@ -5,14 +5,14 @@ Imports Xunit
 Public Class AssinarTests
 
     <Fact>
-    Public Sub J1_AssinaPeloNrInscDoArquivo()
+    Public Sub AssinaPeloNrInscDoArquivo()
         Dim arquivo As String = EscreveEvento("22222222000122")
         Assert.Equal(0, New ClsAssinaXML().AssinarArquivo(arquivo, "00"))
         Assert.True(AssinadoPor(arquivo, Certificado("EMPRESA Y")))
     End Sub
 
     <Fact>
-    Public Sub J1_OSerialVenceONrInsc()
+    Public Sub OSerialVenceONrInsc()
         Dim certX = Certificado("EMPRESA X")
         Dim arquivo As String = EscreveEvento("22222222000122")
         Assert.Equal(0, New ClsAssinaXML().AssinarArquivo(arquivo, certX.SerialNumber.ToLower, ""))
@@ -20,7 +20,7 @@ Public Class AssinarTests
     End Sub
 
     <Fact>
-    Public Sub J1_SemCertificadoNemArquivo_Falha()
+    Public Sub SemCertificadoNemArquivo_Falha()
         Dim arquivo As String = EscreveEvento("33333333000133")
         Dim obj As New ClsAssinaXML
         Assert.Equal(-1, obj.AssinarArquivo(arquivo, "00"))
@@ -30,7 +30,7 @@ Public Class AssinarTests
     End Sub
 
     <Fact>
-    Public Sub J1_ProcuraONrInscForaDoCaminhoUsual()
+    Public Sub ProcuraONrInscForaDoCaminhoUsual()
         Dim arquivo As String = Path.Combine(NovaPastaDeTrabalho(), "evento.xml")
         File.WriteAllText(arquivo, "<evtInfoEmpregador Id=""ID1""><ideEvento><tpAmb>2</tpAmb></ideEvento>" &
             "<ideEmpregador><tpInsc>1</tpInsc><nrInsc>22222222000122</nrInsc></ideEmpregador></evtInfoEmpregador>")
@@ -41,7 +41,7 @@ Public Class AssinarTests
     End Sub
 
     <Fact>
-    Public Sub J1_FalhaAoAssinar_DeixaOArquivoNoLugar()
+    Public Sub FalhaAoAssinar_DeixaOArquivoNoLugar()
         Dim arquivo As String = EscreveEvento("22222222000122")
         Dim original As String = File.ReadAllText(arquivo)
         Dim semChave As New X509Certificate2(Certificado("EMPRESA Y").RawData)

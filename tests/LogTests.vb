@@ -11,7 +11,7 @@ Public Class LogTests
     End Sub
 
     <Fact>
-    Public Sub J5_GravaLogEApagaLogsAntigos()
+    Public Sub GravaLogEApagaLogsAntigos()
         File.WriteAllText(config, "geralog=true" & vbCrLf & "diaslog=30" & vbCrLf)
         Try
             NovaPastaDeTrabalho()
@@ -35,7 +35,7 @@ Public Class LogTests
     End Sub
 
     <Fact>
-    Public Sub J5_SemConfigCriaPadraoENaoGrava()
+    Public Sub SemConfigCriaPadraoENaoGrava()
         File.Delete(config)
         NovaPastaDeTrabalho()
         Dim obj As New ClsAssinaXML
@@ -45,7 +45,7 @@ Public Class LogTests
     End Sub
 
     <Fact>
-    Public Sub J7_GravaLogOldAcrescentaOTexto()
+    Public Sub GravaLogOldAcrescentaOTexto()
         NovaPastaDeTrabalho()
         ' Under MONO_IOMAP=all, "C:\log.txt" lands in a folder named "C:" of the working folder.
         Directory.CreateDirectory("C:")

@@ -43,7 +43,7 @@ Public Class RemotoTests
     End Sub
 
     <Fact>
-    Public Sub J2_AssinaPeloServico()
+    Public Sub AssinaPeloServico()
         Dim arquivo As String = EscreveEvento("22222222000122")
         Assert.Equal(0, New ClsAssinaXML().AssinarArquivo(arquivo, "00", url))
         Assert.True(AssinadoPor(arquivo, Certificado("EMPRESA Y")))
@@ -68,7 +68,7 @@ Public Class RemotoTests
     End Function
 
     <Fact>
-    Public Sub J4_EscolheCertificadoDoServico()
+    Public Sub EscolheCertificadoDoServico()
         ' The dialog lists the service's entries; its X button closes it and the whole list comes back.
         Dim listados As Integer
         Dim lista As String = LeCertificadoComDialogo(Sub(frm)

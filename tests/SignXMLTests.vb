@@ -6,7 +6,7 @@ Imports Xunit
 Public Class SignXMLTests
 
     <Fact>
-    Public Sub J6_AssinaturaConfereComAChave()
+    Public Sub AssinaturaConfereComAChave()
         Dim chave As New RSACryptoServiceProvider(2048)
         Dim xDoc As New XmlDocument
         xDoc.LoadXml("<evento><nrInsc>22222222000122</nrInsc></evento>")
