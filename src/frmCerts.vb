@@ -1,19 +1,19 @@
 ''' <summary>
-''' Callers put the certificate list in srtCerts before showing the form and read the chosen entry
+''' Callers put the certificate list in strCerts before showing the form and read the chosen entry
 ''' back from it after DialogResult OK.
 ''' </summary>
 Friend Class frmCerts
-    Public Shared srtCerts As String
+    Public Shared strCerts As String
     Public Shared Property StrReturn() As String
         Get
             Try
-                Return srtCerts
+                Return strCerts
             Catch
             End Try
         End Get
         Set(ByVal value As String)
             Try
-                srtCerts = value
+                strCerts = value
             Catch
             End Try
         End Set
@@ -25,11 +25,11 @@ Friend Class frmCerts
         Dim listCert() As String
 
         ' Entries are separated by LF. Text without any LF becomes one entry with "CN=" prefixed.
-        If InStr(srtCerts, Chr(10)) > 0 Then
-            listCert = Split(srtCerts, Chr(10))
+        If InStr(strCerts, vbLf) > 0 Then
+            listCert = Split(strCerts, vbLf)
         Else
             ReDim listCert(0)
-            listCert(0) = "CN=" & srtCerts
+            listCert(0) = "CN=" & strCerts
         End If
 
 
@@ -90,7 +90,7 @@ Friend Class frmCerts
     Private Sub lsvCerts_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lsvCerts.SelectedIndexChanged
 
         ' Returns the raw entry, not the formatted display text.
-        Me.srtCerts = lsvCerts.SelectedItems(0).SubItems(1).Text & ""
+        strCerts = lsvCerts.SelectedItems(0).SubItems(1).Text & ""
 
         Me.DialogResult = Windows.Forms.DialogResult.OK
 

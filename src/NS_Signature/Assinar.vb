@@ -77,9 +77,9 @@ Public Class Assinar
                 Resultado = soap.CallWebService(sUrlEndPoint, webservice, metodo, parameters)
                 Dim x As DialogResult = showDialog(Resultado & "")
                 If x = Windows.Forms.DialogResult.OK Then
-                    ' On OK, the selection is read back from frmCerts.srtCerts, which showDialog
+                    ' On OK, the selection is read back from frmCerts.strCerts, which showDialog
                     ' seeded with the service's list.
-                    Resultado = frmCerts.srtCerts
+                    Resultado = frmCerts.strCerts
                 End If
             Catch ex As Exception
 
@@ -433,7 +433,7 @@ CNPJEncontrado:
             Dim frm As New frmCerts
             ' The list is stored on frmCerts before the form opens, so the form can read it while
             ' loading.
-            frmCerts.srtCerts = pCertsString & ""
+            frmCerts.strCerts = pCertsString & ""
             Return frm.ShowDialog
         Catch excecao As Exception
             Throw excecao
