@@ -75,8 +75,8 @@ Public Class Assinar
             ' above is returned.
             Try
                 Resultado = soap.CallWebService(sUrlEndPoint, webservice, metodo, parameters)
-                Dim x As DialogResult = showDialog(Resultado & "")
-                If x = Windows.Forms.DialogResult.OK Then
+                Dim resposta As DialogResult = showDialog(Resultado & "")
+                If resposta = Windows.Forms.DialogResult.OK Then
                     ' On OK, the selection is read back from frmCerts.strCerts, which showDialog
                     ' seeded with the service's list.
                     Resultado = frmCerts.strCerts
@@ -96,15 +96,14 @@ Public Class Assinar
     ''' Signs the file in place. A Nothing certificate returns an XML comment and leaves the file
     ''' untouched.
     ''' </summary>
-    Public Function AssinarXML(ByVal pArquivoXML As String, ByVal pCertificado As System.Security.Cryptography.X509Certificates.X509Certificate2) As String
+    Public Function AssinarXML(ByVal pArquivoXML As String, ByVal pCertificado As X509Certificate2) As String
 
         Dim strReader As StreamReader = File.OpenText(pArquivoXML)
         Dim strXML As String = strReader.ReadToEnd()
         Dim retorno As String = String.Empty
 1248:
         strReader.Close()
-        Dim ss As String = String.Empty
-        Resultado = 0
+        Resultado = ResultadoAssinatura.XMLAssinadoSucesso
 
         If pCertificado Is Nothing Then
             Return "<!-- não assinado - não encontrou certificado válido -->"
@@ -131,7 +130,7 @@ Public Class Assinar
             ' on the same instance.
             retorno = Mensagem & ""
         Catch ex As System.Security.SecurityException
-            Resultado = 4
+            Resultado = ResultadoAssinatura.ErroAssinarDocumento
             Mensagem += "Erro ao assinar o documento - Security" & ex.Message
             retorno = Mensagem
         Catch ex As System.Security.Cryptography.CryptographicException
@@ -140,7 +139,7 @@ Public Class Assinar
             Mensagem += "Erro ao assinar o documento - Crypto linha: " & Erl() & " " & ex.Message
             Throw New Exception(Mensagem & " Tente remover e reimportar o certificado (SerialNumber:" & pCertificado.SerialNumber & " ou outro válido) com a chave privada! " & vbCrLf & ex.Message & " linha:" & Erl())
         Catch ex As Exception
-            Resultado = 4
+            Resultado = ResultadoAssinatura.ErroAssinarDocumento
             Mensagem += "Erro ao assinar o documento - " & ex.Message
             retorno = Mensagem
 1335:
@@ -159,7 +158,7 @@ Public Class Assinar
 1430:
         Try
 1432:
-            Dim mCert As New X509Certificate2
+            Dim mCert As X509Certificate2
             Dim cParaColocarCertificado As New X509Certificates.X509Store(X509Certificates.StoreName.My, X509Certificates.StoreLocation.CurrentUser)
 1437:
             cParaColocarCertificado.Open(X509Certificates.OpenFlags.OpenExistingOnly)
@@ -362,7 +361,7 @@ CNPJEncontrado:
             End If
 
             'Ajuste para listar apenas um certificado para assinatura em lotes
-            Dim coll As New X509Certificate2Collection
+            Dim coll As X509Certificate2Collection
             ' SingleSelection guarantees at most one certificate, so coll(0) is the only choice.
             coll = X509Certificate2UI.SelectFromCollection(cCerts, "Certificado(s) Digital(Is) disponível(Is)", "Selecione o certificado digital para uso no Humanus", X509SelectionFlag.SingleSelection)
 
