@@ -66,7 +66,6 @@ Public Class ClsAssinaXML
         Dim retorno_assinatura As String
         retorno_assinatura = "vai assinar..."
         Try
-            Dim obj As New NS_Signature.Assinar
             retorno_assinatura = AssinarArquivoString(pEvento, pSerialNumber, "")
         Catch ex As Exception
             grava_evento(ex.Message)
@@ -136,7 +135,7 @@ Public Class ClsAssinaXML
             ' second, or twelve hours apart, share a file; append mode keeps both.
             Dim objWsw As New StreamWriter("SyveLinlog" & Now.ToString("yyyyMMddhhmmss") & ".txt", True)
 
-            objWsw.Write("[" & Now.ToString("yyyy/MM/dd hh:mm:ss") & "]: " & pS & Chr(13) + Chr(10))
+            objWsw.Write("[" & Now.ToString("yyyy/MM/dd hh:mm:ss") & "]: " & pS & vbCrLf)
 
             objWsw.Close()
 
